@@ -189,11 +189,9 @@ Public Class HttpFileRequest
                     fileLength = theResponse.ContentLength
                 Else
                     'add length of message to the
-                    'appended file length plus one to
-                    'account for the colon in the hidden
-                    'append message
+                    'appended file length
                     fileLength = fileAppend + _
-                        theResponse.ContentLength + 1
+                        theResponse.ContentLength
                 End If
 
                 'calculate the percent completed
@@ -291,20 +289,15 @@ Public Class HttpFileRequest
             'get the total elapsed seconds
             elapsedSeconds = CInt(totalElapseds)
             'get the total elapsed minutes
-            elapsedMinutes = CInt(Math.Round(elapsedSeconds / 60))
+            elapsedMinutes = elapsedSeconds \ 60
             'get the total elapsed hours
-            elapsedHours = CInt(Math.Round(elapsedMinutes / 60))
+            elapsedHours = elapsedMinutes \ 60
             'calculate hours - only use hours under 24 hours
-            elapsedHours = CInt(elapsedHours - (Math.Round(elapsedHours / 24) * 24))
-            ' Taking away the nearest multiple can leave a negative value. It is flipped to
-            ' positive so Format never shows a minus sign, e.g. -20 becomes 20.
-            If elapsedHours < 0 Then elapsedHours = elapsedHours - (elapsedHours * 2)
+            elapsedHours = elapsedHours Mod 24
             'calculate minutes - only use minutes less than 60 minutes
-            elapsedMinutes = CInt(elapsedMinutes - (Math.Round(elapsedMinutes / 60) * 60))
-            If elapsedMinutes < 0 Then elapsedMinutes = elapsedMinutes - (elapsedMinutes * 2)
+            elapsedMinutes = elapsedMinutes Mod 60
             'calculate seconds - only use seconds less than 60 seconds
-            elapsedSeconds = CInt(elapsedSeconds - (Math.Round(elapsedSeconds / 60) * 60))
-            If elapsedSeconds < 0 Then elapsedSeconds = elapsedSeconds - (elapsedSeconds * 2)
+            elapsedSeconds = elapsedSeconds Mod 60
             'return hms, 24hr elapsed time
             Return Format(elapsedHours, "00") & ":" & _
                 Format(elapsedMinutes, "00") & ":" & _
@@ -331,21 +324,17 @@ Public Class HttpFileRequest
             secondsRemaining = CInt((bytesTotal - bytesTransferred) / _
                 (bytesPerSecond + 1))
             'set minutes remaining
-            minutesRemaining = CInt(Math.Round((secondsRemaining / 60)))
+            minutesRemaining = secondsRemaining \ 60
             'set hours remaining
-            hoursRemaining = CInt(Math.Round((minutesRemaining / 60)))
+            hoursRemaining = minutesRemaining \ 60
             'calculate hours - only use hours under 24 hours
-            hoursRemaining = CInt(hoursRemaining - (Math.Round((hoursRemaining / 24)) * 24))
-            ' Negatives are flipped the same way as in timeElapsed. A rate of zero is handled by
-            ' the +1 in the divisor, and values too large for CInt fall to the ArithmeticException
-            ' catch.
-            If hoursRemaining < 0 Then hoursRemaining = hoursRemaining - (hoursRemaining * 2)
+            hoursRemaining = hoursRemaining Mod 24
+            ' A rate of zero is handled by the +1 in the divisor, and values too large for CInt
+            ' fall to the ArithmeticException catch.
             'calculate minutes - only use minutes less than 60 minutes
-            minutesRemaining = CInt(minutesRemaining - (Math.Round((minutesRemaining / 60)) * 60))
-            If minutesRemaining < 0 Then minutesRemaining = minutesRemaining - (minutesRemaining * 2)
+            minutesRemaining = minutesRemaining Mod 60
             'calculate seconds - only use seconds less than 60 seconds
-            secondsRemaining = CInt(secondsRemaining - (Math.Round((secondsRemaining / 60)) * 60))
-            If secondsRemaining < 0 Then secondsRemaining = secondsRemaining - (secondsRemaining * 2)
+            secondsRemaining = secondsRemaining Mod 60
             'return hms, 24hr remaining time
             Return Format(hoursRemaining, "00") & ":" & _
                 Format(minutesRemaining, "00") & ":" & _

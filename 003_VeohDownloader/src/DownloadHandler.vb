@@ -23,7 +23,7 @@ Partial Public Class DownloadHandler
 
     ''' <summary>
     ''' Returns the resume offset: 0 when the file is missing or will be overwritten, otherwise its
-    ''' length plus one, e.g. 1001 for a 1,000-byte file.
+    ''' length, e.g. 1000 for a 1,000-byte file.
     ''' </summary>
     Private Function fileExists(ByVal filePath As String) As Long
         Dim fi As New IO.FileInfo(filePath)
@@ -31,7 +31,7 @@ Partial Public Class DownloadHandler
 
         If fi.Exists Then
             Dim response As MsgBoxResult = MsgBox("Overwrite existing file?" & vbCrLf & vbCrLf & "If no, will try to resume.", MsgBoxStyle.YesNo)
-            If response = MsgBoxResult.No Then bytesOffset = fi.Length + 1
+            If response = MsgBoxResult.No Then bytesOffset = fi.Length
         End If
 
         Return bytesOffset
