@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' Looks a video up by its permalink through the Veoh API and raises FoundByPermalinkId with
 ''' what DownloadHandler needs. Failures, including a "fail" reply, reach ExceptionThrown.
