@@ -323,14 +323,14 @@ Public Class HttpFileRequest
             'set seconds remaining
             secondsRemaining = CInt((bytesTotal - bytesTransferred) / _
                 (bytesPerSecond + 1))
+            ' A rate of zero is handled by the +1 in the divisor, and values too large for CInt
+            ' fall to the ArithmeticException catch.
             'set minutes remaining
             minutesRemaining = secondsRemaining \ 60
             'set hours remaining
             hoursRemaining = minutesRemaining \ 60
             'calculate hours - only use hours under 24 hours
             hoursRemaining = hoursRemaining Mod 24
-            ' A rate of zero is handled by the +1 in the divisor, and values too large for CInt
-            ' fall to the ArithmeticException catch.
             'calculate minutes - only use minutes less than 60 minutes
             minutesRemaining = minutesRemaining Mod 60
             'calculate seconds - only use seconds less than 60 seconds

@@ -34,8 +34,8 @@ Partial Public Class AutoUpdate
         AddHandler httpHtmlRequest.onExceptionThrown, AddressOf Me.onExceptionThrown
         AddHandler httpHtmlRequest.onStatusUpdate, AddressOf Me.onStatusUpdate
 
-        BeginHttpWorker()
         RaiseEvent autoUpdateStatus("Checking for updates...")
+        BeginHttpWorker()
     End Sub
 
     Private Sub EndAutoUpdateCheck(ByVal ar As IAsyncResult)
