@@ -92,6 +92,9 @@ Partial Public Class veoh
                         httpRequest.CookieContainer.Add(httpRequest.RequestUri, New Cookie(headerCookie.Split("=")(0).Trim, headerCookie.Split("=")(1)))
                     End If
                 Next
+                If Not requestProxy Is Nothing And Not customRequest Is Nothing Then
+                    httpRequest.Proxy = requestProxy
+                End If
                 ' Every method other than exactly "GET" (case-sensitive) gets a body built from
                 ' PostParams.
                 If Not customRequest.Method = "GET" Then
@@ -111,9 +114,6 @@ Partial Public Class veoh
                     ' Closing the writer also closes the request stream, which completes the body
                     ' before the response is requested.
                     writer.Close()
-                End If
-                If Not requestProxy Is Nothing And Not customRequest Is Nothing Then
-                    httpRequest.Proxy = requestProxy
                 End If
             End If
             ' This assigns the shared WithEvents field, which the local variable of the same name

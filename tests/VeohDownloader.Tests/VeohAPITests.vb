@@ -97,7 +97,8 @@ Public Class VeohAPITests
         custom.Referer = "http://www.veoh.com/?from=%API_REQUEST%"
         custom.Cookie = "session=abc; lang=en;"
         custom.PostParams = "request=%API_REQUEST%"
-        Dim video As New veoh.video(API_KEY, custom)
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:1")
+        Dim video As New veoh.video(API_KEY, custom, StandIn.Proxy)
         video.permalink = "v1001SunsetHb"
         Assert.Contains("permalinkId=""v1001SunsetHb""", reply(Sub(callback) video.BeginFindByPermalink(callback)))
     End Sub
