@@ -21,9 +21,11 @@ Public Class Main
 
     ''' <summary>
     ''' Only the inner exception's text reaches the status bar.
+    ''' The lookup or download has ended, so the button reads "Download" again.
     ''' </summary>
     Private Sub throwException(ByVal message As String, ByVal innerException As Exception)
         statusStripUpdate(innerException.Message)
+        cmdDownload.Text = "Download"
     End Sub
 
     Private Sub statusStripUpdate(ByVal status As String)
