@@ -112,6 +112,7 @@ Public Class HttpFileRequest
         End Try
 
         'create the file stream
+        Dim theFileStream As FileStream = Nothing
         Try
             'create the byte counters
             Dim numberOfBytesTransferred, byteTransferRate As Long
@@ -120,7 +121,6 @@ Public Class HttpFileRequest
             Dim fileLength, fileAppend As Long
 
             'check for append type
-            Dim theFileStream As FileStream
             If append = False Then
                 ' FileMode.Create truncates any existing file at this path.
                 theFileStream = New FileStream(Me.localFilePath, FileMode.Create)
@@ -193,6 +193,9 @@ Public Class HttpFileRequest
                     fileLength = fileAppend + _
                         theResponse.ContentLength
                 End If
+                ' A response without a Content-Length reports -1, so the total is never taken as
+                ' less than what has arrived.
+                If fileLength < numberOfBytesTransferred Then fileLength = numberOfBytesTransferred
 
                 'calculate the percent completed
                 percent = numberOfBytesTransferred / _
@@ -246,6 +249,9 @@ Public Class HttpFileRequest
             theFileStream.Close()
             theFileStream.Dispose()
         Catch ex As Exception
+            ' Both streams are closed first, keeping the bytes written so far.
+            If theFileStream IsNot Nothing Then theFileStream.Close()
+            theResponse.Close()
             'throw exception 
             Me.throwException("", ex)
             ' Leaves without raising onFileTransferDone or starting the callback.

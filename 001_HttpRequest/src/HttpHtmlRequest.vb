@@ -89,6 +89,8 @@ Public Class HttpHtmlRequest
             theStreamReader.Close()
             theStreamReader.Dispose()
         Catch ex As Exception
+            ' Closing the response also closes the stream the reader reads.
+            theResponse.Close()
             'throw exception 
             Me.throwException("", ex)
             ' On failure neither the status event nor asyncCallback runs.

@@ -56,6 +56,59 @@ Public Class HttpRequestTests
         Assert.Equal(New Object() {100S, CLng(video.Length), CLng(video.Length)}, New Object() {last(0), last(2), last(3)})
     End Sub
 
+    ''' <summary>
+    ''' Answers one request with the head and body given, as a server on this machine that the
+    ''' stand-in is not. reset ends the connection with a TCP reset.
+    ''' </summary>
+    Private Shared Function answerOnce(ByVal head As String, ByVal body() As Byte, ByVal reset As Boolean) As HttpWebRequest
+        Dim server As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        server.Start()
+        server.BeginAcceptSocket(Sub(ar)
+                                     Dim connection As Sockets.Socket = server.EndAcceptSocket(ar)
+                                     connection.Receive(New Byte(4095) {})
+                                     connection.Send(Text.Encoding.ASCII.GetBytes(head & vbCrLf & vbCrLf).Concat(body).ToArray())
+                                     Thread.Sleep(500)
+                                     If reset Then connection.LingerState = New Sockets.LingerOption(True, 0)
+                                     connection.Close()
+                                     server.Stop()
+                                 End Sub, Nothing)
+        Dim request As HttpWebRequest = WebRequest.Create("http://127.0.0.1:" & CType(server.LocalEndpoint, IPEndPoint).Port & "/")
+        request.Proxy = Nothing
+        Return request
+    End Function
+
+    <Fact>
+    Public Sub FileRequestWithoutAContentLengthCountsTheBytesItGets()
+        Dim body() As Byte = VideoBytes("v1001SunsetHb", 40000)
+        Dim saveAs As String = Path.Combine(NewFolder(), "sunset.flv")
+        Dim done As New TaskCompletionSource(Of Object)
+        Dim last() As Object = Nothing
+        Dim fileRequest As New HttpRequest.HttpFileRequest(answerOnce("HTTP/1.1 200 OK" & vbCrLf & "Connection: close", body, False),
+                                                           Sub(ar) done.TrySetResult(ar.AsyncState), saveAs, "sunset")
+        AddHandler fileRequest.onExceptionThrown, Sub(message, ex) done.TrySetResult(ex)
+        AddHandler fileRequest.onFileTransferStatusUpdate,
+            Sub(data, percent, perSecond, total, transferred, elapsed, remaining) last = {percent, total, transferred}
+        fileRequest.httpRequest()
+        Assert.Equal(Of Object)("sunset", Wait(done))
+        Assert.Equal(body, File.ReadAllBytes(saveAs))
+        Assert.Equal(New Object() {100S, 40000L, 40000L}, last)
+    End Sub
+
+    <Fact>
+    Public Sub AConnectionResetRaisesTheErrorAndLetsGoOfTheFile()
+        Dim saveAs As String = Path.Combine(NewFolder(), "sunset.flv")
+        Dim failure As Exception = Nothing
+        Dim fileRequest As New HttpRequest.HttpFileRequest(answerOnce("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 40000",
+                                                           VideoBytes("v1001SunsetHb", 10000), True), Nothing, saveAs, Nothing)
+        AddHandler fileRequest.onExceptionThrown, Sub(message, ex) failure = ex
+        fileRequest.httpRequest()
+        Assert.NotNull(failure)
+        ' The part received is in the file, and the file is closed.
+        Using part As FileStream = File.Open(saveAs, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Assert.Equal(10000L, part.Length)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AFailedFileRequestRaisesOnlyOnExceptionThrown()
         Dim saveAs As String = Path.Combine(NewFolder(), "missing.flv")
