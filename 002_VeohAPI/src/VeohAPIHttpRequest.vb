@@ -8,6 +8,8 @@ Public Class VeohAPIHttpRequest
     Private apiRequest As HttpWebRequest
     Private asyncCallback As AsyncCallback
     Public httpWorker As workerDelegate
+    ' The callback of the caller whose call made this request.
+    Public callerCallback As AsyncCallback
     Private cCancellationPending As Boolean
 
     Public Property CancelRequest() As Boolean
@@ -61,6 +63,7 @@ Public Class VeohAPIHttpRequest
             httpRespStream.Close()
             httpRespStream.Dispose()
         Catch ex As Exception
+            httpResponse.Close()
             throwException("", ex)
             Exit Sub
         End Try

@@ -30,7 +30,12 @@ Partial Public Class veoh
     Private Shared Sub NewApiCall(ByVal apiCall As String, ByVal apiParameters As String, ByVal asyncCallback As AsyncCallback)
         ' The text before the first dot picks which nested class's shared events receive status
         ' and exceptions. For "search.user" that is search. Any other prefix adds no handler, and
-        ' events raised by veoh then go nowhere.
+        ' events raised by veoh then go nowhere. The handlers of an earlier call are removed first,
+        ' so each event is raised once, to the class of the latest call.
+        RemoveHandler onStatusUpdate, AddressOf veoh.search.updateStatus
+        RemoveHandler onExceptionThrown, AddressOf veoh.search.throwException
+        RemoveHandler onStatusUpdate, AddressOf veoh.video.updateStatus
+        RemoveHandler onExceptionThrown, AddressOf veoh.video.throwException
         Select Case apiCall.Split(".")(0)
             Case "search"
                 AddHandler onStatusUpdate, AddressOf veoh.search.updateStatus
@@ -45,7 +50,8 @@ Partial Public Class veoh
             If requestProxy Is Nothing And customRequest Is Nothing Or Not requestProxy Is Nothing And customRequest Is Nothing Then
                 ' Each parameter string starts with "&", so it can follow the method name
                 ' directly. For example, "search.user" with "&userId=5" gives
-                ' ...execute.xml?method=veoh.search.user&userId=5 followed by the apiKey pair.
+                ' ...execute.xml?method=veoh.search.user&userId=5 followed by the apiKey pair. The
+                ' Begin methods URL-encode each text value, so "&", "+" or "#" stays inside it.
                 httpRequest = WebRequest.Create("http://www.veoh.com/rest/v2/execute.xml?method=veoh." + apiCall + apiParameters)
                 httpRequest.UserAgent = "veohplugin-1.1.2 service (NT 5.1; IE 7.0; en-US Windows)"
                 httpRequest.Method = "GET"
@@ -85,11 +91,11 @@ Partial Public Class veoh
                         If httpRequest.CookieContainer Is Nothing Then
                             httpRequest.CookieContainer = New CookieContainer
                         End If
-                        ' The name is the trimmed text before the first "=". The value is the text
-                        ' after it, up to any second "=". A piece with no "=" throws
+                        ' The name is the trimmed text before the first "=". The value is all the
+                        ' text after it. A piece with no "=" throws
                         ' IndexOutOfRangeException. Cookies are scoped to RequestUri, which is the
                         ' custom URL when one was given.
-                        httpRequest.CookieContainer.Add(httpRequest.RequestUri, New Cookie(headerCookie.Split("=")(0).Trim, headerCookie.Split("=")(1)))
+                        httpRequest.CookieContainer.Add(httpRequest.RequestUri, New Cookie(headerCookie.Split("=")(0).Trim, headerCookie.Split(New Char() {"="c}, 2)(1)))
                     End If
                 Next
                 If Not requestProxy Is Nothing And Not customRequest Is Nothing Then
@@ -104,8 +110,8 @@ Partial Public Class veoh
                     httpRequest.ServicePoint.Expect100Continue = False
                     ' ContentLength has to be set before GetRequestStream is called. It is
                     ' computed from the same replaced text written below, so the two expressions
-                    ' must change together.
-                    httpRequest.ContentLength = customRequest.PostParams.Replace("%API_REQUEST%", System.Uri.EscapeDataString("http://www.veoh.com/rest/v2/execute.xml?method=veoh." + apiCall + apiParameters)).Length
+                    ' must change together. It counts the UTF-8 bytes that the writer sends.
+                    httpRequest.ContentLength = Text.Encoding.UTF8.GetByteCount(customRequest.PostParams.Replace("%API_REQUEST%", System.Uri.EscapeDataString("http://www.veoh.com/rest/v2/execute.xml?method=veoh." + apiCall + apiParameters)))
                     httpRequest.ContentType = customRequest.ContentType
                     ' GetRequestStream connects synchronously on the calling thread, before the
                     ' worker starts.
@@ -119,8 +125,10 @@ Partial Public Class veoh
             ' This assigns the shared WithEvents field, which the local variable of the same name
             ' hides. Its events reach updateStatus and throwException through their Handles
             ' clauses. Only one request is held at a time, so a new call replaces the previous one
-            ' and its event wiring.
+            ' and its event wiring. The caller's callback travels with the request, where the End
+            ' method of this call finds it.
             veoh.httpRequest = New VeohAPIHttpRequest(httpRequest, asyncCallback)
+            veoh.httpRequest.callerCallback = veoh.asyncCallback
             BeginHttpWorker()
         Catch ex As Exception
             ' The message is left empty; the exception itself carries the detail.
@@ -133,7 +141,7 @@ Partial Public Class veoh
     ''' </summary>
     Private Shared Sub EndHttpWorker(ByVal ar As IAsyncResult)
         Try
-            veoh.httpWorker.EndInvoke(ar)
+            CType(ar.AsyncState, workerDelegate).EndInvoke(ar)
         Catch ex As Exception
             throwException("", ex)
         End Try
@@ -589,8 +597,8 @@ Public Class search
     End Sub
 
     ''' <summary>
-    ''' The callback is stored in a shared field and called by EndCollection. A later Begin call
-    ''' from any instance replaces it before this one finishes.
+    ''' The callback is stored in a shared field, handed to this call's request by NewApiCall, and
+    ''' called by EndCollection, even when a later Begin call has started meanwhile.
     ''' </summary>
     Public Sub BeginCollection(ByRef asyncCallback As AsyncCallback)
         veoh.asyncCallback = asyncCallback
@@ -600,46 +608,46 @@ Public Class search
             ' In VB, Nothing compares equal to "", so both tests ask the same thing: the parameter
             ' is appended only when it is non-empty.
             If Not type = "" Or Not type = Nothing Then
-                apiParameters.Append("&type=" + type)
+                apiParameters.Append("&type=" + WebUtility.UrlEncode(type))
             End If
             If Not sort = "" Or Not sort = Nothing Then
-                apiParameters.Append("&sort=" + sort)
+                apiParameters.Append("&sort=" + WebUtility.UrlEncode(sort))
             End If
             If Not range = "" Or Not range = Nothing Then
-                apiParameters.Append("&range=" + range)
+                apiParameters.Append("&range=" + WebUtility.UrlEncode(range))
             End If
             If Not userQuery = "" Or Not userQuery = Nothing Then
-                apiParameters.Append("&userQuery=" + userQuery)
+                apiParameters.Append("&userQuery=" + WebUtility.UrlEncode(userQuery))
             End If
             If Not collectionId = -1 Then
                 apiParameters.Append("&collectionId=" & collectionId)
             End If
             If Not permalink = "" Or Not permalink = Nothing Then
-                apiParameters.Append("&permalink=" + permalink)
+                apiParameters.Append("&permalink=" + WebUtility.UrlEncode(permalink))
             End If
             If Not maxContentRating = -1 Then
                 apiParameters.Append("&maxContentRating=" & maxContentRating)
             End If
             If Not category = "" Or Not category = Nothing Then
-                apiParameters.Append("&category=" + category)
+                apiParameters.Append("&category=" + WebUtility.UrlEncode(category))
             End If
             If Not metadata = "" Or Not metadata = Nothing Then
-                apiParameters.Append("&metadata=" + metadata)
+                apiParameters.Append("&metadata=" + WebUtility.UrlEncode(metadata))
             End If
             If Not excludeMetadata = "" Or Not excludeMetadata = Nothing Then
-                apiParameters.Append("&excludeMetadata=" + excludeMetadata)
+                apiParameters.Append("&excludeMetadata=" + WebUtility.UrlEncode(excludeMetadata))
             End If
             If Not publisherName = "" Or Not publisherName = Nothing Then
-                apiParameters.Append("&publisherName=" + publisherName)
+                apiParameters.Append("&publisherName=" + WebUtility.UrlEncode(publisherName))
             End If
             If Not featured = Nothing Or featured Then
                 apiParameters.Append("&featured=" & featured)
             End If
             If Not minAverageRating = -1 Then
-                apiParameters.Append("&minAverageRating=" & minAverageRating)
+                apiParameters.Append("&minAverageRating=" & minAverageRating.ToString(Globalization.CultureInfo.InvariantCulture))
             End If
             If Not maxAverageRating = -1 Then
-                apiParameters.Append("&maxAverageRating=" & maxAverageRating)
+                apiParameters.Append("&maxAverageRating=" & maxAverageRating.ToString(Globalization.CultureInfo.InvariantCulture))
             End If
             If Not safe = Nothing Or safe Then
                 apiParameters.Append("&safe=" & safe)
@@ -648,14 +656,14 @@ Public Class search
                 apiParameters.Append("&maxResults=" & maxResults)
             End If
             If Not titleLetter = "" Or Not titleLetter = Nothing Then
-                apiParameters.Append("&titleLetter=" + titleLetter)
+                apiParameters.Append("&titleLetter=" + WebUtility.UrlEncode(titleLetter))
             End If
             If Not offset = -1 Then
                 apiParameters.Append("&offset=" & offset)
             End If
             ' apiKey is appended on every call after the optional parameters, whether or not any
             ' of them were set.
-            apiParameters.Append("&apiKey=" + veoh.apiKey)
+            apiParameters.Append("&apiKey=" + WebUtility.UrlEncode(veoh.apiKey))
         Catch ex As Exception
             throwException("", ex)
             Exit Sub
@@ -669,13 +677,15 @@ Public Class search
         End Try
     End Sub
     ''' <summary>
-    ''' The caller's callback is started on the thread pool with the same IAsyncResult. Any failure
+    ''' ar's worker belongs to the request of this call, which holds this call's callback. The
+    ''' caller's callback is started on the thread pool with the same IAsyncResult. Any failure
     ''' here, including a missing callback, is raised as onExceptionThrown rather than thrown.
     ''' </summary>
     Public Shared Sub EndCollection(ByVal ar As IAsyncResult)
         Try
-            httpRequest.httpWorker.EndInvoke(ar)
-            asyncCallback.BeginInvoke(ar, Nothing, Nothing)
+            Dim request As VeohAPIHttpRequest = CType(ar, Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate.Target
+            request.httpWorker.EndInvoke(ar)
+            request.callerCallback.BeginInvoke(ar, Nothing, Nothing)
         Catch ex As Exception
             throwException("", ex)
         End Try
@@ -686,33 +696,33 @@ Public Class search
         Dim apiParameters As New System.Text.StringBuilder
         Try
             ' Unlike the other parameters, type is always sent, as a bare "&type=" when empty.
-            apiParameters.Append("&type=" + type)
+            apiParameters.Append("&type=" + WebUtility.UrlEncode(type))
             If Not query = "" Or Not query = Nothing Then
-                apiParameters.Append("&query=" + query)
+                apiParameters.Append("&query=" + WebUtility.UrlEncode(query))
             End If
             If Not advSearch = "" Or Not advSearch = Nothing Then
-                apiParameters.Append("&advSearch=" + advSearch)
+                apiParameters.Append("&advSearch=" + WebUtility.UrlEncode(advSearch))
             End If
             If Not sort = "" Or Not sort = Nothing Then
-                apiParameters.Append("&sort=" + sort)
+                apiParameters.Append("&sort=" + WebUtility.UrlEncode(sort))
             End If
             If Not range = "" Or Not range = Nothing Then
-                apiParameters.Append("&range=" + range)
+                apiParameters.Append("&range=" + WebUtility.UrlEncode(range))
             End If
             If Not category = "" Or Not category = Nothing Then
-                apiParameters.Append("&category=" + category)
+                apiParameters.Append("&category=" + WebUtility.UrlEncode(category))
             End If
             If Not tag = "" Or Not tag = Nothing Then
-                apiParameters.Append("&tag=" + tag)
+                apiParameters.Append("&tag=" + WebUtility.UrlEncode(tag))
             End If
             If Not publisherName = "" Or Not publisherName = Nothing Then
-                apiParameters.Append("&publisherName=" + publisherName)
+                apiParameters.Append("&publisherName=" + WebUtility.UrlEncode(publisherName))
             End If
             If Not collectionPermalink = "" Or Not collectionPermalink = Nothing Then
-                apiParameters.Append("&collectionPermalink=" + collectionPermalink)
+                apiParameters.Append("&collectionPermalink=" + WebUtility.UrlEncode(collectionPermalink))
             End If
             If Not permalink = "" Or Not permalink = Nothing Then
-                apiParameters.Append("&permalink=" + permalink)
+                apiParameters.Append("&permalink=" + WebUtility.UrlEncode(permalink))
             End If
             If Not featured = Nothing Or featured Then
                 apiParameters.Append("&featured=" & featured)
@@ -721,16 +731,16 @@ Public Class search
                 apiParameters.Append("&contentRatingId=" & contentRatingId)
             End If
             If Not aowPublisherName = "" Or Not aowPublisherName = Nothing Then
-                apiParameters.Append("&aowPublisherName=" + aowPublisherName)
+                apiParameters.Append("&aowPublisherName=" + WebUtility.UrlEncode(aowPublisherName))
             End If
             If Not aowGuideVideoId = -1 Then
                 apiParameters.Append("&aowGuideVideoId=" & aowGuideVideoId)
             End If
             If Not contentSource = "" Or Not contentSource = Nothing Then
-                apiParameters.Append("&contentSource=" + contentSource)
+                apiParameters.Append("&contentSource=" + WebUtility.UrlEncode(contentSource))
             End If
             If Not ingestSource = "" Or Not ingestSource = Nothing Then
-                apiParameters.Append("&ingestSource=" + ingestSource)
+                apiParameters.Append("&ingestSource=" + WebUtility.UrlEncode(ingestSource))
             End If
             If Not dotComPlayable = Nothing Or dotComPlayable Then
                 apiParameters.Append("&dotComPlayable=" & dotComPlayable)
@@ -744,9 +754,9 @@ Public Class search
             If Not offset = -1 Then
                 apiParameters.Append("&offset=" & offset)
             End If
-            apiParameters.Append("&apiKey=" + veoh.apiKey)
+            apiParameters.Append("&apiKey=" + WebUtility.UrlEncode(veoh.apiKey))
             If Not userToken = "" Or Not userToken = Nothing Then
-                apiParameters.Append("&userToken=" + userToken)
+                apiParameters.Append("&userToken=" + WebUtility.UrlEncode(userToken))
             End If
         Catch ex As Exception
             throwException("", ex)
@@ -760,8 +770,9 @@ Public Class search
     End Sub
     Public Shared Sub EndSearch(ByVal ar As IAsyncResult)
         Try
-            httpRequest.httpWorker.EndInvoke(ar)
-            asyncCallback.BeginInvoke(ar, Nothing, Nothing)
+            Dim request As VeohAPIHttpRequest = CType(ar, Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate.Target
+            request.httpWorker.EndInvoke(ar)
+            request.callerCallback.BeginInvoke(ar, Nothing, Nothing)
         Catch ex As Exception
             throwException("", ex)
         End Try
@@ -772,28 +783,28 @@ Public Class search
         Dim apiParameters As New System.Text.StringBuilder
         Try
             If Not userQuery = "" Or Not userQuery = Nothing Then
-                apiParameters.Append("&userQuery=" + userQuery)
+                apiParameters.Append("&userQuery=" + WebUtility.UrlEncode(userQuery))
             End If
             If Not sort = "" Or Not sort = Nothing Then
-                apiParameters.Append("&sort=" + sort)
+                apiParameters.Append("&sort=" + WebUtility.UrlEncode(sort))
             End If
             If Not range = "" Or Not range = Nothing Then
-                apiParameters.Append("&range=" + range)
+                apiParameters.Append("&range=" + WebUtility.UrlEncode(range))
             End If
             If Not userId = -1 Then
                 apiParameters.Append("&userId=" & userId)
             End If
             If Not username = "" Or Not username = Nothing Then
-                apiParameters.Append("&username=" + username)
+                apiParameters.Append("&username=" + WebUtility.UrlEncode(username))
             End If
             If Not country = "" Or Not country = Nothing Then
-                apiParameters.Append("&country=" + country)
+                apiParameters.Append("&country=" + WebUtility.UrlEncode(country))
             End If
             If Not minAverageRating = -1 Then
-                apiParameters.Append("&minAverageRating=" & minAverageRating)
+                apiParameters.Append("&minAverageRating=" & minAverageRating.ToString(Globalization.CultureInfo.InvariantCulture))
             End If
             If Not maxAverageRating = -1 Then
-                apiParameters.Append("&maxAverageRating=" & maxAverageRating)
+                apiParameters.Append("&maxAverageRating=" & maxAverageRating.ToString(Globalization.CultureInfo.InvariantCulture))
             End If
             If Not maxResults = -1 Then
                 apiParameters.Append("&maxResults=" & maxResults)
@@ -801,7 +812,7 @@ Public Class search
             If Not offset = -1 Then
                 apiParameters.Append("&offset=" & offset)
             End If
-            apiParameters.Append("&apiKey=" + veoh.apiKey)
+            apiParameters.Append("&apiKey=" + WebUtility.UrlEncode(veoh.apiKey))
         Catch ex As Exception
             throwException("", ex)
             Exit Sub
@@ -814,8 +825,9 @@ Public Class search
     End Sub
     Public Shared Sub EndUser(ByVal ar As IAsyncResult)
         Try
-            httpRequest.httpWorker.EndInvoke(ar)
-            asyncCallback.BeginInvoke(ar, Nothing, Nothing)
+            Dim request As VeohAPIHttpRequest = CType(ar, Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate.Target
+            request.httpWorker.EndInvoke(ar)
+            request.callerCallback.BeginInvoke(ar, Nothing, Nothing)
         Catch ex As Exception
             throwException("", ex)
         End Try
@@ -826,61 +838,61 @@ Public Class search
         Dim apiParameters As New System.Text.StringBuilder
         Try
             If Not sort = "" Or Not sort = Nothing Then
-                apiParameters.Append("&sort=" + sort)
+                apiParameters.Append("&sort=" + WebUtility.UrlEncode(sort))
             End If
             If Not range = "" Or Not range = Nothing Then
-                apiParameters.Append("&range=" + range)
+                apiParameters.Append("&range=" + WebUtility.UrlEncode(range))
             End If
             If Not userQuery = "" Or Not userQuery = Nothing Then
-                apiParameters.Append("&userQuery=" + userQuery)
+                apiParameters.Append("&userQuery=" + WebUtility.UrlEncode(userQuery))
             End If
             If Not videoId = -1 Then
                 apiParameters.Append("&videoId=" & videoId)
             End If
             If Not permalink = "" Or Not permalink = Nothing Then
-                apiParameters.Append("&permalink=" + permalink)
+                apiParameters.Append("&permalink=" + WebUtility.UrlEncode(permalink))
             End If
             If Not maxContentRating = -1 Then
                 apiParameters.Append("&maxContentRating=" & maxContentRating)
             End If
             If Not category = "" Or Not category = Nothing Then
-                apiParameters.Append("&category=" + category)
+                apiParameters.Append("&category=" + WebUtility.UrlEncode(category))
             End If
             If Not language = "" Or Not language = Nothing Then
-                apiParameters.Append("&language=" + language)
+                apiParameters.Append("&language=" + WebUtility.UrlEncode(language))
             End If
             If Not subtitle = "" Or Not subtitle = Nothing Then
-                apiParameters.Append("&subtitle=" + subtitle)
+                apiParameters.Append("&subtitle=" + WebUtility.UrlEncode(subtitle))
             End If
             If Not metadata = "" Or Not metadata = Nothing Then
-                apiParameters.Append("&metadata=" + metadata)
+                apiParameters.Append("&metadata=" + WebUtility.UrlEncode(metadata))
             End If
             If Not excludeMetadata = "" Or Not excludeMetadata = Nothing Then
-                apiParameters.Append("&excludeMetadata=" + excludeMetadata)
+                apiParameters.Append("&excludeMetadata=" + WebUtility.UrlEncode(excludeMetadata))
             End If
             If Not publisherName = "" Or Not publisherName = Nothing Then
-                apiParameters.Append("&publisherName=" + publisherName)
+                apiParameters.Append("&publisherName=" + WebUtility.UrlEncode(publisherName))
             End If
             If Not featured = Nothing Or featured Then
                 apiParameters.Append("&featured=" & featured)
             End If
             If Not minAverageRating = -1 Then
-                apiParameters.Append("&minAverageRating=" & minAverageRating)
+                apiParameters.Append("&minAverageRating=" & minAverageRating.ToString(Globalization.CultureInfo.InvariantCulture))
             End If
             If Not maxAverageRating = -1 Then
-                apiParameters.Append("&maxAverageRating=" & maxAverageRating)
+                apiParameters.Append("&maxAverageRating=" & maxAverageRating.ToString(Globalization.CultureInfo.InvariantCulture))
             End If
             If Not contentSource = "" Or Not contentSource = Nothing Then
-                apiParameters.Append("&contentSource=" + contentSource)
+                apiParameters.Append("&contentSource=" + WebUtility.UrlEncode(contentSource))
             End If
             If Not collectionPermalink = "" Or Not collectionPermalink = Nothing Then
-                apiParameters.Append("&collectionPermalink=" + collectionPermalink)
+                apiParameters.Append("&collectionPermalink=" + WebUtility.UrlEncode(collectionPermalink))
             End If
             If Not excludeCollectionPermalink = "" Or Not excludeCollectionPermalink = Nothing Then
-                apiParameters.Append("&excludeCollectionPermalink=" + excludeCollectionPermalink)
+                apiParameters.Append("&excludeCollectionPermalink=" + WebUtility.UrlEncode(excludeCollectionPermalink))
             End If
             If Not tag = "" Or Not tag = Nothing Then
-                apiParameters.Append("&tag=" + tag)
+                apiParameters.Append("&tag=" + WebUtility.UrlEncode(tag))
             End If
             If Not minLength = -1 Then
                 apiParameters.Append("&minLength=" & minLength)
@@ -892,10 +904,10 @@ Public Class search
                 apiParameters.Append("&safe=" & safe)
             End If
             If Not editorTag = "" Or Not editorTag = Nothing Then
-                apiParameters.Append("&editorTag=" + editorTag)
+                apiParameters.Append("&editorTag=" + WebUtility.UrlEncode(editorTag))
             End If
             If Not deviceCompatibility = "" Or Not deviceCompatibility = Nothing Then
-                apiParameters.Append("&deviceCompatibility=" + deviceCompatibility)
+                apiParameters.Append("&deviceCompatibility=" + WebUtility.UrlEncode(deviceCompatibility))
             End If
             If Not maxResults = -1 Then
                 apiParameters.Append("&maxResults=" & maxResults)
@@ -903,7 +915,7 @@ Public Class search
             If Not offset = -1 Then
                 apiParameters.Append("&offset=" & offset)
             End If
-            apiParameters.Append("&apiKey=" + veoh.apiKey)
+            apiParameters.Append("&apiKey=" + WebUtility.UrlEncode(veoh.apiKey))
         Catch ex As Exception
             throwException("", ex)
             Exit Sub
@@ -916,8 +928,9 @@ Public Class search
     End Sub
     Public Shared Sub EndVideo(ByVal ar As IAsyncResult)
         Try
-            httpRequest.httpWorker.EndInvoke(ar)
-            asyncCallback.BeginInvoke(ar, Nothing, Nothing)
+            Dim request As VeohAPIHttpRequest = CType(ar, Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate.Target
+            request.httpWorker.EndInvoke(ar)
+            request.callerCallback.BeginInvoke(ar, Nothing, Nothing)
         Catch ex As Exception
             throwException("", ex)
         End Try
@@ -999,11 +1012,11 @@ Public Class video
         Dim apiParameters As New System.Text.StringBuilder
         Try
             If Not permalink = "" Or Not permalink = Nothing Then
-                apiParameters.Append("&permalink=" + permalink)
+                apiParameters.Append("&permalink=" + WebUtility.UrlEncode(permalink))
             End If
-            apiParameters.Append("&apiKey=" + veoh.apiKey)
+            apiParameters.Append("&apiKey=" + WebUtility.UrlEncode(veoh.apiKey))
             If Not userToken = "" Or Not userToken = Nothing Then
-                apiParameters.Append("&userToken=" + userToken)
+                apiParameters.Append("&userToken=" + WebUtility.UrlEncode(userToken))
             End If
         Catch ex As Exception
             throwException("", ex)
@@ -1021,8 +1034,9 @@ Public Class video
     ''' </summary>
     Public Shared Sub EndFindByPermalink(ByVal ar As IAsyncResult)
         Try
-            httpRequest.httpWorker.EndInvoke(ar)
-            asyncCallback.BeginInvoke(ar, Nothing, Nothing)
+            Dim request As VeohAPIHttpRequest = CType(ar, Runtime.Remoting.Messaging.AsyncResult).AsyncDelegate.Target
+            request.httpWorker.EndInvoke(ar)
+            request.callerCallback.BeginInvoke(ar, Nothing, Nothing)
         Catch ex As Exception
             throwException("", ex)
         End Try

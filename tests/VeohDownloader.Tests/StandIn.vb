@@ -30,8 +30,7 @@ Friend Module StandIn
     End Function
 
     ''' <summary>
-    ''' veoh's EndHttpWorker ends the shared worker after the reply has been handed on; a call
-    ''' started before that replaces the worker, and the old one's end fails in the new call.
+    ''' Lets a call's worker end, and any event that it still raises arrive, before a test goes on.
     ''' </summary>
     Public Sub LetTheApiWorkerEnd()
         Thread.Sleep(250)

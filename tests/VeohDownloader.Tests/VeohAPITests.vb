@@ -51,6 +51,10 @@ Public Class VeohAPITests
         search.offset = 1
         Dim text As String = reply(Sub(callback) search.BeginVideo(callback))
         Assert.Contains("<videoList offset=""1"" items=""1"" numItems=""2""><video videoId=""1004""", text)
+        ' The query is sent whole, "&" and all.
+        Dim both As New veoh.search(API_KEY)
+        both.userQuery = "bread & butter"
+        Assert.Contains("numItems=""1""><video videoId=""1006""", reply(Sub(callback) both.BeginVideo(callback)))
     End Sub
 
     <Fact>
@@ -78,6 +82,29 @@ Public Class VeohAPITests
         search.userQuery = "kitchen"
         Dim text As String = reply(Sub(callback) search.BeginCollection(callback))
         Assert.Contains("<collectionList offset=""0"" items=""1"" numItems=""1""><collection collectionId=""602""", text)
+    End Sub
+
+    <Fact>
+    Public Sub OverlappingCallsReachTheirOwnCallbackAndFailuresTheirOwnClassOnce()
+        Dim video As New veoh.video(API_KEY)
+        video.permalink = "v1004NightBoats"
+        Dim videoReply As New TaskCompletionSource(Of String)
+        video.BeginFindByPermalink(Sub(ar) videoReply.TrySetResult(ar.AsyncState))
+        Dim search As New veoh.search(API_KEY)
+        search.username = "juggler"
+        Assert.Contains("userId=""504""", reply(Sub(callback) search.BeginUser(callback)))
+        Assert.Contains("permalinkId=""v1004NightBoats""", Wait(videoReply))
+
+        Dim reached As New Concurrent.ConcurrentQueue(Of String)
+        Dim toSearch As veoh.search.onExceptionThrownEventHandler = Sub(message, ex) reached.Enqueue("search")
+        Dim toVideo As veoh.video.onExceptionThrownEventHandler = Sub(message, ex) reached.Enqueue("video")
+        AddHandler veoh.search.onExceptionThrown, toSearch
+        AddHandler veoh.video.onExceptionThrown, toVideo
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:1")
+        Assert.StartsWith("WebException", reply(Sub(callback) search.BeginUser(callback)))
+        RemoveHandler veoh.search.onExceptionThrown, toSearch
+        RemoveHandler veoh.video.onExceptionThrown, toVideo
+        Assert.Equal({"search"}, reached.ToArray())
     End Sub
 
     <Fact>
