@@ -42,10 +42,11 @@ Partial Public Class AutoUpdate
         Try
             httpHtmlRequest = Nothing
 
-            ' AsyncState carries the response text. Any error while handling it ends here without
-            ' a further status.
+            ' AsyncState carries the response text. An error while handling it, such as a list that
+            ' is not the expected XML, takes the "unavailable" path as well.
             Me.textResponse(ar.AsyncState)
         Catch ex As Exception
+            Me.textResponse(Nothing)
         End Try
     End Sub
 
@@ -81,8 +82,9 @@ Partial Public Class AutoUpdate
             Dim latestVer As String = classifications(0).Attributes.GetNamedItem("version").Value
             Dim downloadUrl As String = classifications(0).Attributes.GetNamedItem("url").Value
 
-            ' Versions compare as text, not as numbers, so "1.9" sorts above "1.10".
-            If latestVer > Me.version Then
+            ' Versions compare part by part as numbers, so "1.10" is newer than "1.9". Each gets a
+            ' last part of 0, so a lone number such as "050" is a version too.
+            If New Version(latestVer & ".0") > New Version(Me.version & ".0") Then
                 Dim response As MsgBoxResult = MsgBox("A new version of Veoh Downloader is avaliable. Would you like to download it?", MsgBoxStyle.YesNo, "New Version Avaliable")
                 If response = MsgBoxResult.Yes Then
                     Dim downloadUri As Uri = Nothing

@@ -77,8 +77,8 @@ Partial Public Class DownloadHandler
         ' A range is requested only when resuming inside the known size. With a length of 0 the
         ' whole file is fetched.
         If bytesOffset > 0 And bytesOffset < length Then
-            ' Values above Int32.MaxValue, about 2 GB, make CInt throw OverflowException.
-            hrq.AddRange(CInt(bytesOffset), CInt(length))
+            ' The Long overload takes offsets beyond 2 GB.
+            hrq.AddRange(bytesOffset, length)
             range = True
         End If
 

@@ -128,9 +128,17 @@ Public Class Main
     Private Sub cmdDownload_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDownload.Click
 
         ' The button caption doubles as the download state: "Stop" means a lookup or download is
-        ' running, and doneFileTransfer sets it back to "Download".
+        ' running, and doneFileTransfer sets it back to "Download". Until the lookup has found the
+        ' video there is no handler, and Stop lets the lookup go: its events reach nothing.
         If cmdDownload.Text = "Stop" Then
-            handler.StopDownload()
+            If handler Is Nothing Then
+                RemoveHandler veohHandler.ExceptionThrown, AddressOf onExceptionThrown
+                RemoveHandler veohHandler.StatusUpdated, AddressOf onStatusUpdate
+                RemoveHandler veohHandler.FoundByPermalinkId, AddressOf onFindByPermalinkId
+                doneFileTransfer(True)
+            Else
+                handler.StopDownload()
+            End If
             Return
         End If
 
@@ -147,6 +155,7 @@ Public Class Main
         Dim m As Match = rx.Match(txtVeohUrl.Text.Trim())
 
         If m.Success Then
+            handler = Nothing
             veohHandler = New VeohHandler()
             AddHandler veohHandler.ExceptionThrown, AddressOf onExceptionThrown
             AddHandler veohHandler.StatusUpdated, AddressOf onStatusUpdate

@@ -82,6 +82,13 @@ Public Class DownloaderTests
     <Fact>
     Public Sub UpdateCheckFindsNoNewerRelease()
         Assert.Equal({"Checking for updates...", "No new updates.", "Ready"}, checkForUpdates(mainConstant("UPDATE_URL")))
+        ' Versions compare as numbers, part by part: 1.9 is older than 1.10.
+        Dim statuses As New List(Of String)
+        Dim autoUpdate As New AutoUpdate("1.10", "")
+        AddHandler autoUpdate.autoUpdateStatus, Sub(status) statuses.Add(status)
+        GetType(AutoUpdate).GetMethod("textResponse", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(autoUpdate,
+            {"<?xml version=""1.0""?><releases><release version=""1.9"" url=""http://homepage.example/""/></releases>"})
+        Assert.Equal({"No new updates.", "Ready"}, statuses)
     End Sub
 
     <Fact>
