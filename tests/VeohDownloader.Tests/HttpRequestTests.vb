@@ -67,8 +67,11 @@ Public Class HttpRequestTests
                                      Dim connection As Sockets.Socket = server.EndAcceptSocket(ar)
                                      connection.Receive(New Byte(4095) {})
                                      connection.Send(Text.Encoding.ASCII.GetBytes(head & vbCrLf & vbCrLf).Concat(body).ToArray())
-                                     Thread.Sleep(500)
-                                     If reset Then connection.LingerState = New Sockets.LingerOption(True, 0)
+                                     If reset Then
+                                         ' Once the client has read the head, so that the reset cuts the body.
+                                         Thread.Sleep(500)
+                                         connection.LingerState = New Sockets.LingerOption(True, 0)
+                                     End If
                                      connection.Close()
                                      server.Stop()
                                  End Sub, Nothing)
