@@ -287,13 +287,13 @@ Public Class HttpFileRequest
     ''' <summary>
     ''' Turns whole seconds into an hh:mm:ss string.
     ''' </summary>
-    Private Function timeElapsed(ByVal totalElapseds As Long) As String
+    Private Function timeElapsed(ByVal totalElapsedSeconds As Long) As String
         'get hms seconds since
         Dim elapsedSeconds, elapsedMinutes, elapsedHours As Integer
         'protect against overflow on the calculations
         Try
             'get the total elapsed seconds
-            elapsedSeconds = CInt(totalElapseds)
+            elapsedSeconds = CInt(totalElapsedSeconds)
             'get the total elapsed minutes
             elapsedMinutes = elapsedSeconds \ 60
             'get the total elapsed hours

@@ -31,12 +31,11 @@ Public Class VeohAPIHttpRequest
 
         Dim httpRespStream As StreamReader
 
-        Dim httpRequestVeoh As HttpWebRequest = apiRequest
         Dim httpResponse As HttpWebResponse
 
         Try
             ' GetResponse blocks until the server replies.
-            httpResponse = httpRequestVeoh.GetResponse()
+            httpResponse = apiRequest.GetResponse()
         Catch ex As Exception
             ' On failure the error event fires and the callback is never invoked.
             throwException("", ex)

@@ -77,10 +77,10 @@ Partial Public Class AutoUpdate
             xml.LoadXml(textResponse)
             ' Takes the second top-level node as the list root and reads the version and url of
             ' its first entry.
-            Dim classifications As XmlNodeList = xml.ChildNodes(1).ChildNodes
+            Dim releases As XmlNodeList = xml.ChildNodes(1).ChildNodes
 
-            Dim latestVer As String = classifications(0).Attributes.GetNamedItem("version").Value
-            Dim downloadUrl As String = classifications(0).Attributes.GetNamedItem("url").Value
+            Dim latestVer As String = releases(0).Attributes.GetNamedItem("version").Value
+            Dim downloadUrl As String = releases(0).Attributes.GetNamedItem("url").Value
 
             ' Versions compare part by part as numbers, so "1.10" is newer than "1.9". Each gets a
             ' last part of 0, so a lone number such as "050" is a version too.
